@@ -53,11 +53,11 @@ Module ModMain
         Dim idx As Integer = 0
         ' Picks the first free name: if CopiedImage.png and CopiedImage (1).png exist, the picture
         ' is saved as CopiedImage (2).png.
-        While (File.Exists(dirPath & "\" & fName))
+        While (File.Exists(Path.Combine(dirPath, fName)))
             idx += 1
             fName = "CopiedImage (" & idx.ToString() & ")" & ext
         End While
-        Clipboard.GetImage.Save(dirPath & "\" & fName)
+        Clipboard.GetImage.Save(Path.Combine(dirPath, fName), If(ext = ".bmp", Imaging.ImageFormat.Bmp, Imaging.ImageFormat.Png))
     End Sub
 
     ''' <summary>
