@@ -10,7 +10,7 @@ Public Class DirectCopyTests
         Return Start(file, args).StandardOutput.ReadToEnd
     End Function
 
-    ' Runs DirectCopy.exe; with a title, answers that dialog by Enter. True when done and ended.
+    ' Runs DirectCopy.exe; with a title, answers that dialog by Enter. True when answered and it exited 0.
     Private Function Run(args As String, Optional title As String = Nothing) As Boolean
         Dim p As Process = Start("mono", "DirectCopy.exe " & args)
         For i = 1 To 40
