@@ -65,11 +65,15 @@ Module ModMain
     ''' </summary>
     ''' <param name="imgPath">イメージファイルパス</param>
     Private Sub CopyFileImage(ByVal imgPath As String)
-        Dim cpImg As Image = Image.FromFile(imgPath)
-        Clipboard.Clear()
-        Clipboard.SetImage(cpImg)
+        Try
+            Dim cpImg As Image = Image.FromFile(imgPath)
+            Clipboard.Clear()
+            Clipboard.SetImage(cpImg)
+            cpImg.Dispose()
 
-        MsgBox("ファイル " & imgPath & " のイメージをクリップボードにコピーしました。", MsgBoxStyle.Information, "DirectCopy")
+            MsgBox("ファイル " & imgPath & " のイメージをクリップボードにコピーしました。", MsgBoxStyle.Information, "DirectCopy")
+        Catch ex As OutOfMemoryException
+        End Try
     End Sub
 
 End Module

@@ -1,6 +1,6 @@
 ' Stand-in for the Windows clipboard: pictures go on the X clipboard as image/png via xclip.
 Public Class Clipboard
-    ' An -i call's child serves on and keeps its output open: that output is never read.
+    ' An -i call's output is never read: its child keeps it open.
     Private Shared Function Xclip(args As String) As Process
         Return Process.Start(New ProcessStartInfo("xclip", "-selection clipboard " & args) With {
             .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})

@@ -1,4 +1,4 @@
-' One class: the tests share one display and clipboard and must not run at once.
+' One class: its tests run one at a time on one clipboard.
 Public Class DirectCopyTests
     Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
 
@@ -10,7 +10,7 @@ Public Class DirectCopyTests
         Return Start(file, args).StandardOutput.ReadToEnd
     End Function
 
-    ' Runs DirectCopy.exe; with a title, answers that dialog by Enter. True when answered and it exited 0.
+    ' Runs DirectCopy.exe, answers the titled dialog by Enter; true if answered and it exited 0.
     Private Function Run(args As String, Optional title As String = Nothing) As Boolean
         Dim p As Process = Start("mono", "DirectCopy.exe " & args)
         For i = 1 To 40
@@ -33,7 +33,7 @@ Public Class DirectCopyTests
         Dim pic As String = Path.Combine(dir, "pic.png")
         Call New Bitmap(7, 5).Save(pic)
         Assert.True(Run(pic, "DirectCopy"))
-        Assert.Equal(New Size(7, 5), Image.FromStream(Start("xclip", "-selection clipboard -o -t image/png").StandardOutput.BaseStream).Size)
+        Assert.Equal(New Size(7, 5), Clipboard.GetImage.Size)
     End Sub
 
     <Fact>
@@ -50,7 +50,7 @@ Public Class DirectCopyTests
         Next
     End Sub
 
-    ' No picture on the clipboard, a missing folder, or a missing picture file: nothing changes.
+    ' No picture on the clipboard, a missing folder, or a missing or broken file: nothing changes.
     <Fact>
     Public Sub DoesNothingWithoutPictureFolderOrFile()
         Clipboard.Clear()
@@ -58,6 +58,7 @@ Public Class DirectCopyTests
         Clipboard.SetImage(New Bitmap(7, 5))
         Assert.True(Run("/PNG " & Path.Combine(dir, "none")))
         Assert.True(Run(Path.Combine(dir, "none.png")))
+        Assert.True(Run("DirectCopy.exe"))
         Assert.Empty(Directory.GetFileSystemEntries(dir))
         Assert.True(Clipboard.ContainsImage)
     End Sub
